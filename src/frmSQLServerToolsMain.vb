@@ -24,6 +24,9 @@ Public Class frmSQLServerToolsMain
         frmSubFormTmp.WindowState = FormWindowState.Maximized
 
     End Sub
+    Private Sub HelpToolStripButton_Click(sender As Object, e As EventArgs) Handles HelpToolStripButton.Click
+        frmSQLServerToolsInfo.Show()
+    End Sub
     Private Sub CloseAllToolStripMenuItem_Click(sender As Object,
                                                 e As EventArgs)
         ' MDI 子フォームをすべて閉じます。
