@@ -422,7 +422,7 @@ Public Class frmSQLServerToolsConnDb
 
     End Sub
 
-    Private Sub frmSQLServerToolsConnDb_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub frmSQLServerToolsConnDb_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         pRetVal = GetSaveFormSetting(False)
 
         PutlstLog2File()
@@ -526,8 +526,8 @@ Public Class frmSQLServerToolsConnDb
         mbolReadInfo = True
 
         LstLog.BeginUpdate()
-        LstLog.Items.Clear()
         PutlstLog2File()
+        LstLog.Items.Clear()
 
         pGetOwnerTable2div(LstTables.SelectedItem.ToString, strOwner, strTableName)
         PutTableName2FieldInfo(strOwner, strTableName)
