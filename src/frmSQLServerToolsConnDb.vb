@@ -1366,14 +1366,13 @@ Public Class frmSQLServerToolsConnDb
             Loop
 
             ' Removes from the "no log yet" list every source table that already has a log table.
-            ' The prefix length is cut off the log table name. Example: "l_dbo_Orders" minus
-            ' Len("l_dbo_") = 6 leaves "Orders". Matching uses the table name only, so a table
+            ' The prefix and the source owner are cut off the log table name. Example: "l_dbo_Orders"
+            ' with prefix "l_" leaves "Orders". Matching uses the table name only, so a table
             ' with that name under any owner is removed.
             If lngLogTable > -1 Then
 
                 For lngCntLog = 0 To lngLogTable
-                    lngLogHeadLen = Len(strHead & infLogTable(lngLogTable).Owner & "_")
-                    strTableName = Mid(infLogTable(lngCntLog).TableName, lngLogHeadLen + 1)
+                    pGetLogOwnerTable2div(infLogTable(lngCntLog).TableName, strHead, strOwner, strTableName)
                     For lngCntObject = 0 To lngObjectTable
                         If infObjectTable(lngCntObject).TableName = strTableName Then
                             strView = "[" & infObjectTable(lngCntObject).Owner & "].[" & infObjectTable(lngCntObject).TableName & "]"
@@ -1688,6 +1687,7 @@ Public Class frmSQLServerToolsConnDb
 
             strLogHeader = TxtLogHeader.Text
             pGetLogOwnerTable2div(strTableNameLog, strLogHeader, strObjectOwner, strTableNameObject)
+            strLogHeader = TxtLogHeader.Text & strObjectOwner & "_"
             strLogTableTitle = "[" & strObjectOwner & "].[" & strTableNameObject & "]"
 
             '-------------------
@@ -1793,7 +1793,7 @@ Public Class frmSQLServerToolsConnDb
                                 infFieldObject(lngCnt1).TypeName = Mid(infFieldObject(lngCnt1).TypeName, 1, lngCnt2 - 1)
                             End If
 
-                            strSQL = "ALTER TABLE [" & strObjectOwner & "].[" & strTableNameLog & "] ADD [" & infFieldObject(lngCnt1).Name & "]"
+                            strSQL = "ALTER TABLE [" & strLogOwner & "].[" & strTableNameLog & "] ADD [" & infFieldObject(lngCnt1).Name & "]"
                             strSQL = strSQL & "[" & infFieldObject(lngCnt1).TypeName & "] "
                             strSQL = strSQL & CreateDataType2SQLfield(infFieldObject(lngCnt1))
                             pRetVal = ExecuteQuery(strSQL, rMsg, objConn, objCmd)
@@ -1810,7 +1810,6 @@ Public Class frmSQLServerToolsConnDb
                     ' CreateTrigger needs them exactly once, with TRIGGER_NUMBER last.
                     bolRestore = True
                     strSQL = AddLogTable2Field(infFieldObject)
-                    strLogHeader = TxtLogHeader.Text & strObjectOwner & "_"
                     pRetVal = CreateTrigger(strObjectOwner, strTableNameObject, strLogOwner, strLogHeader, infFieldObject, rMsg, objConn, objCmd)
                     If pRetVal = eRetCode.failed Then
                         ReCheckLogTable = enumRetCode.Infail
@@ -1831,6 +1830,7 @@ Public Class frmSQLServerToolsConnDb
                             Case mFIELD_TRIGGER_LOG_DATE
                             Case mFIELD_TRIGGER_HOST_NAME
                             Case mFIELD_TRIGGER_MODE
+                            Case mFIELD_TRIGGER_NUMBER
                             Case Else
                                 If infFieldOrg(lngCnt1).bolFind = False Then
                                     pAddListBoxItem("----" & infFieldOrg(lngCnt1).Name, LstLog, False, False, True, False, False, False, True)
@@ -1861,7 +1861,7 @@ Public Class frmSQLServerToolsConnDb
 
                     For lngCnt1 = 0 To UBound(infFieldObject)
                         If infFieldObject(lngCnt1).bolUnMachLen Or infFieldObject(lngCnt1).bolUnMachTypeName Then
-                            strSQL = "ALTER TABLE [log].[" & strTableNameLog & "] ALTER COLUMN [" & infFieldObject(lngCnt1).Name & "]"
+                            strSQL = "ALTER TABLE [" & strLogOwner & "].[" & strTableNameLog & "] ALTER COLUMN [" & infFieldObject(lngCnt1).Name & "]"
                             strSQL = strSQL & "[" & infFieldObject(lngCnt1).TypeName & "] "
 
                             strSQL = strSQL & CreateDataType2SQLfield(infFieldObject(lngCnt1))
