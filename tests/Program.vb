@@ -74,7 +74,8 @@ Friend Class Program
 End Class
 
 ''' <summary>
-''' Answers the message boxes that open while it lives, in order, and keeps their texts.
+''' Answers the message boxes that open while it lives, in order (then No, or OK where there is no No),
+''' and keeps their texts.
 ''' </summary>
 Friend Class Dialogs
     Implements IDisposable
@@ -92,7 +93,7 @@ Friend Class Dialogs
     Private Sub Answer(sender As Object, e As EventArgs)
         For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType().Name = "MessageBoxForm" AndAlso f.Visible).ToList()
             Texts.Add(CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)))
-            Dim answer = If(answers.Count > 0, answers.Dequeue(), DialogResult.OK)
+            Dim answer = If(answers.Count > 0, answers.Dequeue(), DialogResult.No)
             Dim buttons = box.Controls.OfType(Of Button)()
             Dim button = If(buttons.FirstOrDefault(Function(b) b.DialogResult = answer), buttons.First())
             button.PerformClick()
@@ -124,14 +125,14 @@ Friend Module Sample
         End Using
     End Function
 
-    ''' <summary>Rebuilds the sample and drops the program's pooled connections to it.</summary>
+    ''' <summary>Clears the program's pooled connections, then rebuilds the sample (dropping the tests' schema audit too).</summary>
     Public Sub Reset()
         Dim folder = New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
         Do Until File.Exists(Path.Combine(folder.FullName, "stubs", "sample.sql"))
             folder = folder.Parent
         Loop
         SqlConnection.ClearAllPools()
-        Psql(File.ReadAllText(Path.Combine(folder.FullName, "stubs", "sample.sql")))
+        Psql("DROP SCHEMA IF EXISTS audit CASCADE;" & File.ReadAllText(Path.Combine(folder.FullName, "stubs", "sample.sql")))
     End Sub
 
 End Module
