@@ -89,13 +89,13 @@ Public Class LogTableTests
                 Assert.Contains("--型変更または長さの変更がありました.", Program.Items(conn.LstLog))
                 Assert.DoesNotContain(Program.Items(conn.LstLog), Function(line) line.Contains("失敗"))
             End Sub)
-        Assert.Equal("CustomerID integer, CustomerName character varying(50), Kana character varying(200), Notes text, " &
+        Assert.Equal("CustomerID integer, CustomerName character varying(50), Kana character varying(200), Notes text, Photo bytea, " &
                      "CreatedAt timestamp(3) without time zone, TRIGGER_LOG_DATE timestamp(3) without time zone, " &
                      "TRIGGER_HOST_NAME character varying(100), TRIGGER_MODE character varying(10), TRIGGER_NUMBER integer, " &
                      "Phone character varying(20)", Columns("log.""l_dbo_Customers"""))
         Sample.Psql("UPDATE dbo.""Customers"" SET ""Phone"" = '03-1234' WHERE ""CustomerID"" = 1; UPDATE dbo.""Customers"" SET ""Phone"" = '06-5678' WHERE ""CustomerID"" = 1")
-        ' The text column Notes is left out of the trigger: its log column stays empty.
-        Assert.Equal("1|山田商店||03-1234|_UPD", Sample.Psql("SELECT ""CustomerID"", ""CustomerName"", ""Notes"", ""Phone"", ""TRIGGER_MODE""" &
+        ' The text and image columns Notes and Photo are left out of the trigger: their log columns stay empty.
+        Assert.Equal("1|山田商店|||03-1234|_UPD", Sample.Psql("SELECT ""CustomerID"", ""CustomerName"", ""Notes"", ""Photo"", ""Phone"", ""TRIGGER_MODE""" &
                                                      " FROM log.""l_dbo_Customers"" WHERE ""Phone"" IS NOT NULL"))
     End Sub
 
