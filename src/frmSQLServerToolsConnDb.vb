@@ -1255,7 +1255,6 @@ Public Class frmSQLServerToolsConnDb
         Dim lngCntLog As Integer = 0
         Dim lngCntObject As Integer = 0
         GetTableList = enumRetCode.Ok
-        Dim lngLogHeadLen As Integer = 0    'LogHead
         Dim bolOpen As Boolean = False
         Dim bolOpen2 As Boolean = False
         Dim strSql As String = ""
