@@ -885,8 +885,8 @@ Public Class frmSQLServerToolsConnDb
 
     ''' <summary>
     ''' Adds the size suffix for a column from its sp_columns DATA_TYPE code. Codes 2 and 3 get
-    ''' (precision,scale), for example PRECISION 10 and SCALE 2 give "(10,2) ". money takes no
-    ''' precision and is left bare. The listed string and binary codes get (length). Every other
+    ''' (precision,scale), for example PRECISION 10 and SCALE 2 give "(10,2) ". money and smallmoney
+    ''' take no precision and are left bare. The listed string and binary codes get (length). Every other
     ''' code gets nothing. The same text is used for the DDL and for the field display.
     ''' </summary>
     Private Function CreateDataType2SQLfield(ByVal InfF As mstFdInfo) As String
@@ -894,7 +894,7 @@ Public Class frmSQLServerToolsConnDb
 
         Select Case InfF.DataType
             Case 2, 3
-                If InfF.TypeName = "money" Then
+                If InfF.TypeName = "money" Or InfF.TypeName = "smallmoney" Then
 
                 Else
                     strCmp = "(" & InfF.DataLen.ToString & "," & InfF.DataScale.ToString & ") "

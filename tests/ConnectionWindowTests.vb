@@ -121,7 +121,7 @@ Public Class ConnectionWindowTests
                 Dim line = Function(name As String, type As String, nullable As String) name.PadRight(20) & vbTab & type.PadRight(15) & nullable
                 Assert.Equal({"■フィールド情報:[dbo].[Orders]", line("OrderID", "int identity", " not null"),
                               line("CustomerID", "int", " not null"), line("Amount", "decimal(10,2)", " null"),
-                              line("Price", "money", " null"), line("OrderDate", "datetime", " null"),
+                              line("Price", "money", " null"), line("Discount", "smallmoney", " null"), line("OrderDate", "datetime", " null"),
                               line("Shipped", "bit", " not null")}, Program.Items(conn.LstLog))
                 Assert.Equal("1,234", conn.lblTableRows.Text)
                 conn.LstTables.SelectedItem = "[dbo].[Customers]"

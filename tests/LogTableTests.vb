@@ -38,7 +38,7 @@ Public Class LogTableTests
                 Assert.Equal({"[dbo].[Customers]", "[dbo].[Products]"}, Program.Items(conn.LstNotLog))
                 Assert.Equal({"[log].[l_dbo_Orders]"}, Program.Items(conn.LstLogTable))
             End Sub)
-        Assert.Equal("OrderID integer, CustomerID integer, Amount numeric(10,2), Price money, OrderDate timestamp(3) without time zone, " &
+        Assert.Equal("OrderID integer, CustomerID integer, Amount numeric(10,2), Price money, Discount smallmoney, OrderDate timestamp(3) without time zone, " &
                      "Shipped boolean, TRIGGER_LOG_DATE timestamp(3) without time zone, TRIGGER_HOST_NAME character varying(100), " &
                      "TRIGGER_MODE character varying(10), TRIGGER_NUMBER integer", Columns("log.""l_dbo_Orders"""))
         Assert.Equal("TRIGGER_NUMBER", Sample.Psql("SELECT string_agg(column_name, ', ') FROM information_schema.columns" &

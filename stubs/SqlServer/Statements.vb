@@ -140,7 +140,9 @@ Public Class Statements
     Private Shared Function PgType(name As String, size As String) As String
         Select Case name.ToLowerInvariant()
             Case "int" : Return "integer"
-            Case "bigint", "smallint", "real", "money", "text" : Return name.ToLowerInvariant()
+            Case "bigint", "smallint", "real", "money", "smallmoney", "text"
+                If size <> "" Then Throw New NotSupportedException($"Cannot specify a column width on data type {name}.")
+                Return name.ToLowerInvariant()
             Case "bit" : Return "boolean"
             Case "varchar", "nvarchar" : Return $"varchar({size})"
             Case "char" : Return $"char({size})"
@@ -275,7 +277,7 @@ Public Class Statements
 
     ' One row per column, with SQL Server's type name and ODBC type code.
     Private Function SpColumns(m As Match) As DataTable
-        Dim columns = Query("select column_name::text, data_type::text, character_maximum_length, numeric_precision," &
+        Dim columns = Query("select column_name::text, coalesce(domain_name, data_type)::text as data_type, character_maximum_length, numeric_precision," &
                             " numeric_scale, is_nullable::text, is_identity::text from information_schema.columns" &
                             " where table_name = @p0 and (table_schema = @p1 or @p1 = '')" &
                             " order by table_schema, ordinal_position",
@@ -295,6 +297,7 @@ Public Class Statements
                 Case "text" : typeName = "text" : code = -1 : precision = Integer.MaxValue
                 Case "numeric" : typeName = "decimal" : code = 3 : precision = column("numeric_precision") : scale = column("numeric_scale")
                 Case "money" : typeName = "money" : code = 3 : precision = 19 : scale = 4
+                Case "smallmoney" : typeName = "smallmoney" : code = 3 : precision = 10 : scale = 4
                 Case "timestamp without time zone" : typeName = "datetime" : code = 11 : precision = 23 : scale = 3
                 Case "boolean" : typeName = "bit" : code = -7 : precision = 1 : scale = 0
                 Case "uuid" : typeName = "uniqueidentifier" : code = -11 : precision = 36
