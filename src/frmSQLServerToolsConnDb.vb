@@ -469,7 +469,7 @@ Public Class frmSQLServerToolsConnDb
     End Sub
 
     Private Sub LstLog_Click(sender As Object, e As EventArgs) Handles LstLog.Click
-        If LstLog.Items.Count <= 0 Then Exit Sub
+        If LstLog.Items.Count <= 0 Or LstLog.SelectedItem Is Nothing Then Exit Sub
 
         TxtLogDetail.Text = LstLog.SelectedItem.ToString
         TxtLogDetail.Visible = True
@@ -481,7 +481,7 @@ Public Class frmSQLServerToolsConnDb
     Private Sub LstLog_SelectedIndexChanged(sender As Object, e As EventArgs) Handles LstLog.SelectedIndexChanged
         If LstLog.Items.Count <= 0 Then Exit Sub
 
-        If TxtLogDetail.Visible = False Then Exit Sub
+        If TxtLogDetail.Visible = False Or LstLog.SelectedItem Is Nothing Then Exit Sub
 
         TxtLogDetail.Text = LstLog.SelectedItem.ToString
 

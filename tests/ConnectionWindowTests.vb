@@ -163,6 +163,10 @@ Public Class ConnectionWindowTests
                 Program.Raise(conn.LstLog, "Click")
                 Assert.True(conn.TxtLogDetail.Visible)
                 Assert.Equal("○接続成功しました.", conn.TxtLogDetail.Text)
+                ' A click that leaves no line selected (Ctrl+click) changes nothing.
+                conn.LstLog.ClearSelected()
+                Program.Raise(conn.LstLog, "Click")
+                Assert.Equal("○接続成功しました.", conn.TxtLogDetail.Text)
                 conn.CmdCloseDetail.PerformClick()
                 Assert.False(conn.TxtLogDetail.Visible OrElse conn.CmdCloseDetail.Visible)
                 conn.LstTables.SelectedItem = "[dbo].[Orders]"
