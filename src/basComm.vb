@@ -1,5 +1,7 @@
 Imports System.Data.SqlClient
 Imports System.IO
+Imports System.Security.Cryptography
+Imports System.Text
 Imports System.Text.RegularExpressions
 
 ''' <summary>
@@ -189,8 +191,20 @@ Module basComm
     End Function
 
     ''' <summary>
+    ''' 設定ファイルに保存する文字列を現在のユーザーだけが戻せる形(データ保護 API、Base64)にする
+    ''' </summary>
+    Public Function pProtectText(ByVal strText As String) As String
+        Return Convert.ToBase64String(ProtectedData.Protect(Encoding.UTF8.GetBytes(strText), Nothing, DataProtectionScope.CurrentUser))
+    End Function
+
+    Public Function pUnprotectText(ByVal strText As String) As String
+        Return Encoding.UTF8.GetString(ProtectedData.Unprotect(Convert.FromBase64String(strText), Nothing, DataProtectionScope.CurrentUser))
+    End Function
+
+    ''' <summary>
     ''' サーバ一覧(setting\SQLServerToolsServer.ini)の読込(bolGet = True)/保存(False)。
-    ''' 1行は "サーバ名[TAB]データベース[TAB]ユーザー[TAB]パスワード"。
+    ''' 1行は "サーバ名[TAB]データベース[TAB]ユーザー[TAB]パスワード" で、パスワードを含むため
+    ''' 1行ずつ pProtectText で保護して保存する。
     ''' </summary>
     Public Function pGetSaveServerName(ByVal objList As ListBox, ByVal bolGet As Boolean, ByVal bolFlag3 As Boolean) As enumRetCode
         Dim strFile As String = pAppPath() & "\setting"
@@ -207,12 +221,12 @@ Module basComm
 
                 objList.Items.Clear()
                 For Each strLine In File.ReadAllLines(strFile)
-                    If strLine <> "" Then objList.Items.Add(strLine)
+                    If strLine <> "" Then objList.Items.Add(pUnprotectText(strLine))
                 Next
             Else
                 Dim sw As New StreamWriter(strFile, False)
                 For intCnt = 0 To objList.Items.Count - 1
-                    sw.WriteLine(objList.Items(intCnt).ToString)
+                    sw.WriteLine(pProtectText(objList.Items(intCnt).ToString))
                 Next
                 sw.Close()
             End If

@@ -1476,7 +1476,8 @@ Public Class frmSQLServerToolsConnDb
     ''' <summary>
     ''' Reads (True) or writes (False) setting\SQLServerToolsConnDb.ini. Each line is "KEY:value"
     ''' and is split at the first colon only, so a value may itself contain colons. Example:
-    ''' "DATABASE_NAME:Sales" sets TxtDbName to "Sales".
+    ''' "DATABASE_NAME:Sales" sets TxtDbName to "Sales". The password is written protected for the
+    ''' current user (DB_PASSWORD_PROTECTED); a plain DB_PASSWORD line of an older file is still read.
     ''' </summary>
     Private Function GetSaveFormSetting(ByVal bolGet As Boolean) As enumRetCode
         Dim strError As String = ""
@@ -1517,6 +1518,8 @@ Public Class frmSQLServerToolsConnDb
                                     TxtUser.Text = Mid(strText, lngCnt + 1)
                                 Case "DB_PASSWORD:"
                                     TxtPass.Text = Mid(strText, lngCnt + 1)
+                                Case "DB_PASSWORD_PROTECTED:"
+                                    TxtPass.Text = pUnprotectText(Mid(strText, lngCnt + 1))
                                 Case "LOG_HEADER:"
                                     TxtLogHeader.Text = Mid(strText, lngCnt + 1)
                                 Case "LOG_SCHEMA:"
@@ -1550,7 +1553,7 @@ Public Class frmSQLServerToolsConnDb
                 sw.Write("SERVER_COMPUTER_NAME:" & CmbServer.Text & vbCrLf)
                 sw.Write("DATABASE_NAME:" & TxtDbName.Text & vbCrLf)
                 sw.Write("DB_USER_NAME:" & TxtUser.Text & vbCrLf)
-                sw.Write("DB_PASSWORD:" & TxtPass.Text & vbCrLf)
+                sw.Write("DB_PASSWORD_PROTECTED:" & pProtectText(TxtPass.Text) & vbCrLf)
                 sw.Write("LOG_HEADER:" & TxtLogHeader.Text & vbCrLf)
                 sw.Write("LOG_SCHEMA:" & TxtLogSchema.Text & vbCrLf)
 

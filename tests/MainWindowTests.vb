@@ -43,9 +43,12 @@ Public Class MainWindowTests
             End Sub)
         Dim saved = File.ReadAllLines(Path.Combine(Program.AppDir, "setting", "SQLServerToolsConnDb.ini"))
         For Each key In {"SERVER_COMPUTER_NAME:127.0.0.1", "DATABASE_NAME:sample", "DB_USER_NAME:obdato",
-                         "DB_PASSWORD:obdato", "LOG_HEADER:x_", "LOG_SCHEMA:log"}
+                         "DB_PASSWORD_PROTECTED:", "LOG_HEADER:x_", "LOG_SCHEMA:log"}
             Assert.Contains(saved, Function(line) line.StartsWith(key))
         Next
+        ' The password is not kept in plain text, neither there nor in the server list.
+        Assert.DoesNotContain(saved, Function(line) line.StartsWith("DB_PASSWORD") AndAlso line.Contains("obdato"))
+        Assert.DoesNotContain("obdato", File.ReadAllText(Path.Combine(Program.AppDir, "setting", "SQLServerToolsServer.ini")))
         Assert.Contains("FORM_WIDTH:900", File.ReadAllLines(Path.Combine(Program.AppDir, "setting", "SQLServerToolsMain.ini")))
 
         Program.Run(
