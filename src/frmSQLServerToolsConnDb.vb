@@ -1305,8 +1305,9 @@ Public Class frmSQLServerToolsConnDb
                     strSql = strSql & " o.name as TABLE_NAME"
                     strSql = strSql & ",u.NAME AS TABLE_OWNER"
                     strSql = strSql & " FROM sysobjects as o"
-                    strSql = strSql & "   INNER JOIN sysusers "
+                    strSql = strSql & "   INNER JOIN sysusers as u"
                     strSql = strSql & "       ON o.uid = u.uid"
+                    strSql = strSql & " WHERE o.xtype = 'u'"
                     strSql = strSql & " Order By 2,1"
                 Case enumSQLServerVer.vErr
                     strSql = "Select distinct"
