@@ -1204,7 +1204,7 @@ Public Class frmSQLServerToolsConnDb
             ' fresh connection, matches sysindexes on the table name only and shows the first row,
             ' for example 12345 as "12,345".
             If bolOpen Then
-                objReader.Close()
+                If objReader IsNot Nothing Then objReader.Close()
                 objConn.Close()
 
 
