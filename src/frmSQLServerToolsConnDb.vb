@@ -2271,6 +2271,9 @@ Public Class frmSQLServerToolsConnDb
 
         Catch e As Exception
             strMsg = e.Message
+            pAddListBoxItem("×Drop Trigger に失敗しました." & strMsg, LstLog, False, False, True, False, False, False, True)
+        Finally
+            If objConn IsNot Nothing Then objConn.Close()
         End Try
 
     End Sub
