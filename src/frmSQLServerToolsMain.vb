@@ -125,6 +125,11 @@ Public Class frmSQLServerToolsMain
                 strExMsg = "ファイルからのデータ取得エラー"
             End Try
         Else
+            ' A minimized window keeps the old file, so the next start keeps the last saved size.
+            If Me.WindowState = FormWindowState.Minimized Then
+                Exit Sub
+            End If
+
             If File.Exists(strFilePath) = True Then
                 '保存用
                 File.Delete(strFilePath)
@@ -132,11 +137,6 @@ Public Class frmSQLServerToolsMain
                 If File.Exists(strFilePath) = True Then
                     Exit Sub
                 End If
-            End If
-
-            ' The old file is already gone, so the next start keeps the designer size.
-            If Me.WindowState = FormWindowState.Minimized Then
-                Exit Sub
             End If
 
             '保存用
