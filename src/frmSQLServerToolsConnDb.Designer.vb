@@ -55,7 +55,7 @@ Partial Class frmSQLServerToolsConnDb
         Me.CmdDisableTrigger = New System.Windows.Forms.Button()
         Me.CmdMatch = New System.Windows.Forms.Button()
         Me.CmdDelLogTables = New System.Windows.Forms.Button()
-        Me.CmdTest = New System.Windows.Forms.Button()
+        Me.CmdDelTrigger = New System.Windows.Forms.Button()
         Me.LstLog = New System.Windows.Forms.ListBox()
         Me.Label9 = New System.Windows.Forms.Label()
         Me.TxtLogDetail = New System.Windows.Forms.TextBox()
@@ -468,14 +468,14 @@ Partial Class frmSQLServerToolsConnDb
         Me.CmdDelLogTables.Text = "ログテーブル削除"
         Me.CmdDelLogTables.UseVisualStyleBackColor = True
         '
-        'CmdTest
+        'CmdDelTrigger
         '
-        Me.CmdTest.Location = New System.Drawing.Point(226, 3)
-        Me.CmdTest.Name = "CmdTest"
-        Me.CmdTest.Size = New System.Drawing.Size(103, 24)
-        Me.CmdTest.TabIndex = 78
-        Me.CmdTest.Text = "トリガーの削除"
-        Me.CmdTest.UseVisualStyleBackColor = True
+        Me.CmdDelTrigger.Location = New System.Drawing.Point(226, 3)
+        Me.CmdDelTrigger.Name = "CmdDelTrigger"
+        Me.CmdDelTrigger.Size = New System.Drawing.Size(103, 24)
+        Me.CmdDelTrigger.TabIndex = 78
+        Me.CmdDelTrigger.Text = "トリガーの削除"
+        Me.CmdDelTrigger.UseVisualStyleBackColor = True
         '
         'LstLog
         '
@@ -594,7 +594,7 @@ Partial Class frmSQLServerToolsConnDb
         Me.PanInfo.BackColor = System.Drawing.Color.FromArgb(224, 224, 224)
         Me.PanInfo.BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D
         Me.PanInfo.Controls.Add(Me.CmdCloseInfo)
-        Me.PanInfo.Controls.Add(Me.CmdTest)
+        Me.PanInfo.Controls.Add(Me.CmdDelTrigger)
         Me.PanInfo.Controls.Add(Me.CmdNowInfo)
         Me.PanInfo.Location = New System.Drawing.Point(660, 257)
         Me.PanInfo.Name = "PanInfo"
@@ -715,7 +715,7 @@ Partial Class frmSQLServerToolsConnDb
     Friend WithEvents LstSchema As System.Windows.Forms.ListBox
     Friend WithEvents CmdCloseDetail As System.Windows.Forms.Button
     Friend WithEvents CmdEnableTrigger As System.Windows.Forms.Button
-    Friend WithEvents CmdTest As System.Windows.Forms.Button
+    Friend WithEvents CmdDelTrigger As System.Windows.Forms.Button
     Friend WithEvents LstLogTable As System.Windows.Forms.CheckedListBox
     Friend WithEvents objPopUpMenu As System.Windows.Forms.ContextMenuStrip
     Friend WithEvents mnuSelectAll As System.Windows.Forms.ToolStripMenuItem

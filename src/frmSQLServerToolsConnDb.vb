@@ -2213,7 +2213,7 @@ Public Class frmSQLServerToolsConnDb
     End Function
 
 
-    Private Sub CmdTest_Click(sender As Object, e As EventArgs) Handles CmdTest.Click
+    Private Sub CmdDelTrigger_Click(sender As Object, e As EventArgs) Handles CmdDelTrigger.Click
         Dim strCmd As String = "トリガーを削除します."
         strCmd = strCmd & vbCrLf & "よろしいですか?"
 

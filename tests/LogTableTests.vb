@@ -229,7 +229,7 @@ Public Class LogTableTests
                 conn.CmdServerInfo.PerformClick()
                 Assert.True(conn.PanInfo.Visible)
                 Using New Dialogs(DialogResult.Yes)
-                    conn.CmdTest.PerformClick()
+                    conn.CmdDelTrigger.PerformClick()
                 End Using
                 conn.CmdCloseInfo.PerformClick()
                 Assert.False(conn.PanInfo.Visible)
