@@ -1562,8 +1562,8 @@ Public Class frmSQLServerToolsConnDb
 
                 sw.Close()
 
-            Catch Me1 As MissingMethodException
-                strError = Me1.Message
+            Catch ex As MissingMethodException
+                strError = ex.Message
                 Return enumRetCode.Infail
             Catch e As Exception
                 strError = e.Message
@@ -1610,8 +1610,8 @@ Public Class frmSQLServerToolsConnDb
                 Next
                 sw.Close()
 
-            Catch Me1 As MissingMethodException
-                strError = Me1.Message
+            Catch ex As MissingMethodException
+                strError = ex.Message
             Catch e As Exception
                 strError = e.Message
             End Try
@@ -1625,8 +1625,8 @@ Public Class frmSQLServerToolsConnDb
                 Next
                 sw.Close()
 
-            Catch Me1 As MissingMethodException
-                strError = Me1.Message
+            Catch ex As MissingMethodException
+                strError = ex.Message
             Catch e As Exception
                 strError = e.Message
             End Try
