@@ -221,7 +221,7 @@ Public Class frmSQLServerToolsConnDb
                     strLogOwner = TxtLogSchema.Text
 
                     Try
-                        strConn = gConnectString(CmbServer.Text.ToString, TxtDbName.Text.ToString, TxtUser.Text.ToString, TxtPass.Text.ToString)
+                        strConn = gConnectString(CmbServer.Text, TxtDbName.Text, TxtUser.Text, TxtPass.Text)
                         Try
                             objConn = New SqlClient.SqlConnection(strConn)
                             bolOpen = True
@@ -359,7 +359,7 @@ Public Class frmSQLServerToolsConnDb
 
                 AddLogTitle("■ログテーブルの整合性チェック開始")
 
-                strConn = gConnectString(CmbServer.Text.ToString, TxtDbName.Text.ToString, TxtUser.Text.ToString, TxtPass.Text.ToString)
+                strConn = gConnectString(CmbServer.Text, TxtDbName.Text, TxtUser.Text, TxtPass.Text)
 
                 Try
                     objConn = New SqlClient.SqlConnection(strConn)
@@ -632,7 +632,7 @@ Public Class frmSQLServerToolsConnDb
 
         ReDim infFd(0)
 
-        strConn = gConnectString(CmbServer.Text.ToString, TxtDbName.Text.ToString, TxtUser.Text.ToString, TxtPass.Text.ToString)
+        strConn = gConnectString(CmbServer.Text, TxtDbName.Text, TxtUser.Text, TxtPass.Text)
 
         Try
             objConn = New SqlClient.SqlConnection(strConn)
@@ -1080,7 +1080,7 @@ Public Class frmSQLServerToolsConnDb
             objCmd.Dispose()
         Catch e As Exception
             ExecuteQuery = enumRetCode.Infail
-            rMsg = e.Message.ToString
+            rMsg = e.Message
         Finally
             If bolOpen Then objConn.Close()
         End Try
@@ -1150,7 +1150,7 @@ Public Class frmSQLServerToolsConnDb
 
         LstLog.Items.Add(strView)
 
-        strConn = gConnectString(CmbServer.Text.ToString, TxtDbName.Text.ToString, TxtUser.Text.ToString, TxtPass.Text.ToString)
+        strConn = gConnectString(CmbServer.Text, TxtDbName.Text, TxtUser.Text, TxtPass.Text)
         Try
             objConn = New SqlClient.SqlConnection(strConn)
             objCmd = objConn.CreateCommand
@@ -1279,12 +1279,12 @@ Public Class frmSQLServerToolsConnDb
         ' A tab-separated server, database, user and password line for the main form list.
         ' SetServerList later splits such lines on tabs and takes the first field as the server
         ' name.
-        strDbInfo = CmbServer.Text & vbTab & TxtDbName.Text.ToString & vbTab & TxtUser.Text.ToString & vbTab & TxtPass.Text.ToString
+        strDbInfo = CmbServer.Text & vbTab & TxtDbName.Text & vbTab & TxtUser.Text & vbTab & TxtPass.Text
 
-        strConn = gConnectString(CmbServer.Text.ToString, TxtDbName.Text.ToString, TxtUser.Text.ToString, TxtPass.Text.ToString)
+        strConn = gConnectString(CmbServer.Text, TxtDbName.Text, TxtUser.Text, TxtPass.Text)
 
         Try
-            enmVer = pGetSQLServerVersion(CmbServer.Text.ToString, TxtDbName.Text.ToString, TxtUser.Text.ToString, TxtPass.Text.ToString)
+            enmVer = pGetSQLServerVersion(CmbServer.Text, TxtDbName.Text, TxtUser.Text, TxtPass.Text)
 
             ' The catalog query depends on the server version. Every branch orders by owner, then
             ' name. An unknown version (vErr) falls back to sys.all_objects and keeps only user
@@ -1943,11 +1943,11 @@ Public Class frmSQLServerToolsConnDb
         Dim bolOpen2 As Boolean = False
         Dim enmVer As enumSQLServerVer = enumSQLServerVer.vErr
 
-        strConn = gConnectString(CmbServer.Text.ToString, TxtDbName.Text.ToString, TxtUser.Text.ToString, TxtPass.Text.ToString)
+        strConn = gConnectString(CmbServer.Text, TxtDbName.Text, TxtUser.Text, TxtPass.Text)
 
         LstSchema.Items.Clear()
         Try
-            enmVer = pGetSQLServerVersion(CmbServer.Text.ToString, TxtDbName.Text.ToString, TxtUser.Text.ToString, TxtPass.Text.ToString)
+            enmVer = pGetSQLServerVersion(CmbServer.Text, TxtDbName.Text, TxtUser.Text, TxtPass.Text)
 
             Select Case enmVer
                 ' In SQL Server 2000, users act as object owners, so sysusers names stand in for
@@ -2032,7 +2032,7 @@ Public Class frmSQLServerToolsConnDb
             If mRetCode = vbYes Then
                 pEnabledCommandBoutton(Me, False, False, True)
                 AddLogTitle("■ログテーブルの削除開始")
-                strConn = gConnectString(CmbServer.Text.ToString, TxtDbName.Text.ToString, TxtUser.Text.ToString, TxtPass.Text.ToString)
+                strConn = gConnectString(CmbServer.Text, TxtDbName.Text, TxtUser.Text, TxtPass.Text)
                 Try
                     objConn = New SqlClient.SqlConnection(strConn)
 
@@ -2166,7 +2166,7 @@ Public Class frmSQLServerToolsConnDb
             AddLogTitle("■トリガーの無効化")
         End If
 
-        strConn = gConnectString(CmbServer.Text.ToString, TxtDbName.Text.ToString, TxtUser.Text.ToString, TxtPass.Text.ToString)
+        strConn = gConnectString(CmbServer.Text, TxtDbName.Text, TxtUser.Text, TxtPass.Text)
 
         Try
             objConn = New SqlClient.SqlConnection(strConn)
@@ -2239,7 +2239,7 @@ Public Class frmSQLServerToolsConnDb
         Dim lngCnt As Integer = 0
         Dim strMsg As String = ""
 
-        strConn = gConnectString(CmbServer.Text.ToString, TxtDbName.Text.ToString, TxtUser.Text.ToString, TxtPass.Text.ToString)
+        strConn = gConnectString(CmbServer.Text, TxtDbName.Text, TxtUser.Text, TxtPass.Text)
         Try
             objConn = New SqlConnection(strConn)
             objConn.Open()
