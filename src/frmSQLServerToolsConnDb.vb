@@ -273,8 +273,6 @@ Public Class frmSQLServerToolsConnDb
     End Sub
 
     Private Sub CmdConnect_Click(sender As Object, e As EventArgs) Handles CmdConnect.Click
-        Dim strConnString As String = ""
-
         FormClear()
 
         pRetVal = ChkFromData2ServerInfo()
@@ -624,7 +622,6 @@ Public Class frmSQLServerToolsConnDb
 
         Dim objConn As SqlConnection = Nothing
         Dim objCmd As SqlCommand = Nothing
-        Dim objReader As SqlDataReader = Nothing
         Dim strConn As String = ""
         Dim bolOpen As Boolean = False
 
@@ -773,8 +770,6 @@ Public Class frmSQLServerToolsConnDb
         Dim lngFieldCount As Integer = -1
         Dim infFd() As mstFdInfo
         Dim strType As String = ""
-        Dim lngCnt1 As Integer = 0
-        Dim lngCnt2 As Integer = 0
         CrateLogTableTrigger = enumRetCode.Ok
 
         Dim lngPlace As Integer = 0
@@ -1120,7 +1115,6 @@ Public Class frmSQLServerToolsConnDb
         'フィールド一覧をテーブルログに出力
         '---------------------
         Dim strCmd As String = ""
-        Dim lngCnt As Integer = 0
         Dim strView As String = ""
         Dim strTypeName As String = ""
 
@@ -1667,7 +1661,6 @@ Public Class frmSQLServerToolsConnDb
         Dim bolLen As Boolean = False
         Dim bolAddField As Boolean = False
         Dim bolDelField As Boolean = False
-        Dim strLoweType As String = ""
 
         ReDim infFieldOrg(0)
         ReDim infFieldObject(0)
@@ -1764,8 +1757,7 @@ Public Class frmSQLServerToolsConnDb
                         End If
                     Next
 
-                    strLoweType = infFieldOrg(lngCnt2).Name
-                    Select Case strLoweType
+                    Select Case infFieldOrg(lngCnt2).Name
                         Case mFIELD_TRIGGER_LOG_DATE
                         Case mFIELD_TRIGGER_HOST_NAME
                         Case mFIELD_TRIGGER_MODE
@@ -1940,7 +1932,6 @@ Public Class frmSQLServerToolsConnDb
         Dim strConn As String = ""
         Dim strSql As String = ""
         Dim bolOpen As Boolean = False
-        Dim bolOpen2 As Boolean = False
         Dim enmVer As enumSQLServerVer = enumSQLServerVer.vErr
 
         strConn = gConnectString(CmbServer.Text, TxtDbName.Text, TxtUser.Text, TxtPass.Text)
@@ -1969,7 +1960,6 @@ Public Class frmSQLServerToolsConnDb
             objConn.Open()
             PutMDIStatusText("スキーマ情報取得中です...")
             objReader = objCmd.ExecuteReader
-            bolOpen2 = True
 
             Do While (objReader.Read())
                 LstSchema.Items.Add(objReader("name").ToString)
@@ -2232,7 +2222,6 @@ Public Class frmSQLServerToolsConnDb
         Dim objCmd As SqlCommand = Nothing
         Dim strConn As String = ""
         Dim objReader As SqlDataReader = Nothing
-        Dim bolOpen As Boolean = False
         Dim sql As String = "Select * From sys.triggers"
         Dim strList(0) As String
         Dim lngCount As Integer = -1
@@ -2246,7 +2235,6 @@ Public Class frmSQLServerToolsConnDb
             objCmd = objConn.CreateCommand
             objCmd.CommandText = sql
             objReader = objCmd.ExecuteReader
-            bolOpen = True
 
             Do While objReader.Read
                 lngCount = lngCount + 1
