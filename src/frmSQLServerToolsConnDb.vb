@@ -188,7 +188,6 @@ Public Class frmSQLServerToolsConnDb
         Dim objConn As SqlConnection = Nothing
         Dim objCmd As SqlCommand = Nothing
         Dim strConn As String = ""
-        Dim bolOpen As Boolean = False
         Dim strOwner As String = ""
         Dim strTableName As String = ""
         Dim strLogHead As String = ""
@@ -222,13 +221,6 @@ Public Class frmSQLServerToolsConnDb
 
                     Try
                         strConn = gConnectString(CmbServer.Text, TxtDbName.Text, TxtUser.Text, TxtPass.Text)
-                        Try
-                            objConn = New SqlClient.SqlConnection(strConn)
-                            bolOpen = True
-                            objCmd = objConn.CreateCommand
-                        Catch ex As Exception
-                        End Try
-
                         objConn = New SqlClient.SqlConnection(strConn)
                         objCmd = objConn.CreateCommand
 
