@@ -2046,9 +2046,9 @@ Public Class frmSQLServerToolsConnDb
                             strSQL = "DROP TRIGGER [" & strLogOwner & "].[trg_" & strLogTableName
                             'owner.trg_テーブル名_(UPD/DEL)
                             If lngCnt2 = 0 Then
-                                strSQL = strSQL & "_UPD]"
+                                strSQL = strSQL & mMSG_UPD & "]"
                             Else
-                                strSQL = strSQL & "_DEL]"
+                                strSQL = strSQL & mMSG_DEL & "]"
                             End If
                             pRetVal = ExecuteQuery(strSQL, strMsg, objConn, objCmd)
                             If pRetVal = eRetCode.failed Then
